@@ -13,6 +13,7 @@ Public Class Form1
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
+        Me.DataGrid1.DataSource = Me.DataSet1
 
     End Sub
 
@@ -227,8 +228,6 @@ Public Class Form1
     End Sub
 
     Private Sub BindToDataGrid()
-        ' On the first run the grid has no data source yet, and ClearData swallows the resulting
-        ' exception.
         ClearData()
         DataGrid1.SetDataBinding(ds, "Sections")
     End Sub
@@ -239,7 +238,7 @@ Public Class Form1
         ' regardless of case when only one name fits.
         Dim cc As DataColumn = ds.Tables("Contents").Columns("ID")
         Dim relation As DataRelation = _
-        New DataRelation("parent2Child", sc, cc)
+        New DataRelation("parent2Child", sc, cc, False)
         ds.Tables("Contents").ParentRelations.Add(relation)
         Dim r1 As DataRow
         Dim r2 As DataRow
