@@ -99,10 +99,16 @@ Public Class Form1
 
 
         Dim f As New System.IO.StreamReader(filename)
-        If File.Exists(filename & ".sort") Then
-            File.Delete(filename & ".sort")
-        End If
-        Dim sw As New StreamWriter(filename & ".sort")
+        Dim sw As StreamWriter
+        Try
+            If File.Exists(filename & ".sort") Then
+                File.Delete(filename & ".sort")
+            End If
+            sw = New StreamWriter(filename & ".sort")
+        Catch
+            f.Close()
+            Throw
+        End Try
 
 
         ' This restarts in step with the new AutoIncrement id column, which counts from 0 again.
