@@ -25,10 +25,7 @@ Public Class Form1
         Me.OpenFileDialog1.RestoreDirectory = True
         Me.OpenFileDialog1.FileName = "*.snp"
 
-        Dim x As DialogResult
-        x = OpenFileDialog1.ShowDialog()
-
-        If x = Windows.Forms.DialogResult.OK Then
+        If OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Me.TextBox1.Text = OpenFileDialog1.FileName
         End If
 
@@ -81,13 +78,12 @@ Public Class Form1
     End Sub
 
     Private Sub updateProgress(ByRef p As ProgressBar, ByRef f As StreamReader)
-        Dim val As Double, val2 As Integer
+        Dim val As Double
         ' This is Position * 100 / Length. For example, 500000 of 2000000 bytes gives 25. Position
         ' includes the reader's read-ahead buffer, so the bar can run ahead of the current line.
         ' An empty file never reaches here.
         val = 1 / (f.BaseStream.Length / 100) * f.BaseStream.Position
-        val2 = Int(val)
-        p.Value = val2
+        p.Value = Int(val)
     End Sub
     Private Sub ReadSnap(ByVal filename As String)
         Dim fi As New FileInfo(filename)
