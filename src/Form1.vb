@@ -63,11 +63,10 @@ Public Class Form1
         Dim myobj As Object
         If al.Count = 0 Then Return
 
-        Dim mySort As myComparerClass = New myComparerClass()
         ' Only sections starting with "[\" use the offset comparer. Other sections use the default
         ' string order.
         If Me.actSection.StartsWith("[\") Then
-            al.Sort(mySort)
+            al.Sort(New myComparerClass())
         Else
             al.Sort()
         End If
@@ -216,8 +215,7 @@ Public Class Form1
         Dim ds As DataSet
         ds = CType(DataGrid1.DataSource, DataSet)
         Try
-            Dim Tables As DataTableCollection = ds.Tables
-            Tables.Clear()
+            ds.Tables.Clear()
             If tbl_content IsNot Nothing Then
                 tbl_content.Clear()
             End If
